@@ -10,7 +10,7 @@ Public Class Game1
     Inherits Microsoft.Xna.Framework.Game
     Private WithEvents graphics As GraphicsDeviceManager
     Private WithEvents spriteBatch As SpriteBatch
-    Private AnchoP, AltoP, FondoX, FondoY As Integer, OK As Boolean, Tiles(53) As Texture2D, Size As Integer = 32, Nivel As Integer = 1, GoNivel As Boolean, PPo As Boolean, MenuP As Boolean, ComeCome As Texture2D
+    Private AnchoP, AltoP, FondoX, FondoY As Integer, OK As Boolean, Tiles(53) As Texture2D, Size As Integer = 32, Nivel As Integer = 1, GoNivel As Boolean, PPo As Boolean, MenuP As Boolean = True, ComeCome As Texture2D
     Private btnJugar As Boton, btnOpcion As Boton, btnScore As Boton, btnSalir As Boton, btnCanal As Boton, OnCanal As Boolean
     Private MenuO As Boolean = False, Info As Texture2D, btnVolver As Boton, SFX As Texture2D, SMU As Texture2D, DF(2) As Texture2D, TI(3) As Texture2D
     Private rectMouse, rectSFX, rectSMU As Rectangle, rectDF(2), rectTI(3) As Rectangle
@@ -23,6 +23,7 @@ Public Class Game1
     Private LapsusPG As Single = -1, TempoP As Integer = -1, TempoF As Integer = -1, TeclaPul, TeclaAnt As KeyboardState, GAMEO As Texture2D, OnGV As Boolean = False
     Private camara As Camara2D, Music As Song, Sonido(8) As SoundEffect, Fuente1, Fuente2, Fuente3, Fuente4 As SpriteFont, Son As Boolean = True, Mus As Boolean = True, Dif As Byte = 1, Pau As Integer = 36000, SWClickJUGAR As Boolean = False
     Private Mensaje(6) As Texture2D, Ms As Integer = 0, FIN As Boolean = False, finr As Boolean = False
+    Private RatonAnt As ButtonState
     ''' <summary>
     ''' The back buffer is fixed at 960 x 640, and the HUD rows at y 580 to 610 lie inside it.
     ''' </summary>
@@ -145,8 +146,291 @@ Public Class Game1
         camara = New Camara2D(AnchoP, AltoP)
         MyBase.Initialize()
     End Sub
+    ''' <summary>
+    ''' Runs after every Initialize (twice from REINICIO); Content returns what it already loaded.
+    ''' </summary>
+    Protected Overrides Sub LoadContent()
+        Dim XDF() As Integer = {580, 723, 851}, XTI() As Integer = {105, 227, 358, 503}
+        If spriteBatch Is Nothing Then spriteBatch = New SpriteBatch(GraphicsDevice)
+        For i As Integer = 0 To 7
+            Tiles(i) = Content.Load(Of Texture2D)("Img\Bloque" & i)
+        Next
+        For i As Integer = 0 To 5
+            PF(i) = Content.Load(Of Texture2D)("Img\Puntos" & i)
+            Sonido(i) = Content.Load(Of SoundEffect)("Son\Efecto" & i)
+        Next
+        For i As Integer = 0 To 6
+            Mensaje(i) = Content.Load(Of Texture2D)("Img\Mensaje" & i)
+        Next
+        ComeCome = Content.Load(Of Texture2D)("Img\ComeCome")
+        Info = Content.Load(Of Texture2D)("Img\Info")
+        Score = Content.Load(Of Texture2D)("Img\Score")
+        TextP = Content.Load(Of Texture2D)("Img\Jugador")
+        TextG = Content.Load(Of Texture2D)("Img\Fantasmas")
+        IcoVida = Content.Load(Of Texture2D)("Img\Vida")
+        Fruta = Content.Load(Of Texture2D)("Img\Fruta")
+        BarraR = Content.Load(Of Texture2D)("Img\BarraR")
+        BarraV = Content.Load(Of Texture2D)("Img\BarraV")
+        GAMEO = Content.Load(Of Texture2D)("Img\JuegoTerminado")
+        Fuente1 = Content.Load(Of SpriteFont)("Fuentes\Normal")
+        Fuente2 = Content.Load(Of SpriteFont)("Fuentes\Grande")
+        Fuente3 = Fuente1
+        btnJugar = New Boton(Content.Load(Of Texture2D)("Img\BotonJugar"), New Vector2(380, 230))
+        btnOpcion = New Boton(Content.Load(Of Texture2D)("Img\BotonOpciones"), New Vector2(380, 300))
+        btnScore = New Boton(Content.Load(Of Texture2D)("Img\BotonScore"), New Vector2(380, 370))
+        btnSalir = New Boton(Content.Load(Of Texture2D)("Img\BotonSalir"), New Vector2(380, 440))
+        btnCanal = New Boton(Content.Load(Of Texture2D)("Img\BotonCanal"), New Vector2(380, 510))
+        btnVolver = New Boton(Content.Load(Of Texture2D)("Img\BotonVolver"), New Vector2(740, 570))
+        ' Opciones: los rectangulos de clic son donde Draw pone cada indicador
+        SFX = Content.Load(Of Texture2D)(If(Son, "Img\On", "Img\Off"))
+        SMU = Content.Load(Of Texture2D)(If(Mus, "Img\On", "Img\Off"))
+        DIFICULTAD_JUEGO()
+        INICIO_READY()
+        rectSFX = New Rectangle(140, 491, SFX.Width, SFX.Height)
+        rectSMU = New Rectangle(394, 491, SMU.Width, SMU.Height)
+        For i As Integer = 0 To 2
+            rectDF(i) = New Rectangle(XDF(i), 491, DF(i).Width, DF(i).Height)
+        Next
+        For i As Integer = 0 To 3
+            rectTI(i) = New Rectangle(XTI(i), 596, TI(i).Width, TI(i).Height)
+        Next
+        ' Nivel: mapa, musica, salida del jugador y casa de los fantasmas en el centro del campo
+        MapaTiles.CARGAR_MAPA(FondoX)
+        Music = Content.Load(Of Song)("Son\Musica1")
+        If Nivel = 25 Then PosP = New Vector2(64, 288) Else PosP = New Vector2(FondoX \ 2, 384)
+        rectFruta = New Rectangle(PosP.X, PosP.Y, Size, Size)
+        TiFruta = NumT.Next(10, 31)
+        For i As Integer = 0 To Nu
+            PosG(i) = New Vector2(FondoX \ 2 - 64 + (i Mod 4) * Size, 288 - (i \ 4) * Size)
+        Next
+        PlayerM.Load(Size, PosP, 2, 2, AnchoP, AltoP, PASO, 2, 1)
+        Player.Load(TextP, PosP, 32, 32, PlayerM.Movimiento - 1, 4, 72, False, 1.0F, True)
+        VELOCIDADES_GHOST()
+        FANTASMAS_NORMAL(1)
+        NombreB = "EL GRANDE"
+        NombreB2 = "LA SOMBRA"
+    End Sub
     Protected Overrides Sub UnloadContent()
 
+    End Sub
+    Protected Overrides Sub Update(gameTime As GameTime)
+        Dim Raton As MouseState = Mouse.GetState(), Click, Enter As Boolean
+        TeclaAnt = TeclaPul
+        TeclaPul = Keyboard.GetState()
+        Enter = TeclaPul.IsKeyDown(Keys.Enter) And TeclaAnt.IsKeyUp(Keys.Enter)
+        ' Un clic es el boton izquierdo que baja en este cuadro
+        Click = Raton.LeftButton = ButtonState.Pressed And RatonAnt = ButtonState.Released
+        RatonAnt = Raton.LeftButton
+        rectMouse = New Rectangle(Raton.X, Raton.Y, 1, 1)
+        If MenuP Then
+            If Click And btnJugar.Rectangulo.Intersects(rectMouse) Then
+                ' La dificultad elegida en opciones llega a los fantasmas
+                MenuP = False
+                VELOCIDADES_GHOST()
+                FANTASMAS_NORMAL(1)
+            ElseIf Click And btnOpcion.Rectangulo.Intersects(rectMouse) Then
+                MenuP = False
+                MenuO = True
+            ElseIf Click And btnScore.Rectangulo.Intersects(rectMouse) Then
+                MenuP = False
+                MenuS = True
+            ElseIf Click And btnSalir.Rectangulo.Intersects(rectMouse) Then
+                Me.Exit()
+            ElseIf Click And btnCanal.Rectangulo.Intersects(rectMouse) And OnCanal Then
+                OnCanal = False
+                Process.Start(New ProcessStartInfo(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Canal.txt")).Trim()) With {.UseShellExecute = True})
+            End If
+        ElseIf MenuO Then
+            If Click And rectSFX.Intersects(rectMouse) Then
+                Son = Not Son
+                SFX = Content.Load(Of Texture2D)(If(Son, "Img\On", "Img\Off"))
+            End If
+            If Click And rectSMU.Intersects(rectMouse) Then
+                Mus = Not Mus
+                SMU = Content.Load(Of Texture2D)(If(Mus, "Img\On", "Img\Off"))
+            End If
+            For i As Integer = 0 To 2
+                If Click And rectDF(i).Intersects(rectMouse) Then
+                    Dif = i
+                    DIFICULTAD_JUEGO()
+                End If
+            Next
+            For i As Integer = 0 To 3
+                If Click And rectTI(i).Intersects(rectMouse) Then
+                    Pau = {5, 7, 11, 36000}(i)
+                    INICIO_READY()
+                End If
+            Next
+            If Click And btnVolver.Rectangulo.Intersects(rectMouse) Then
+                MenuO = False
+                MenuP = True
+            End If
+        ElseIf MenuS Then
+            If Click And btnVolver.Rectangulo.Intersects(rectMouse) Then
+                MenuS = False
+                MenuP = True
+            End If
+        ElseIf SWName Then
+            Name = InputBox("Nuevo record. Escribe tu nombre:", "ComeCome")
+            If Not ValidoName(Name) Then
+                MsgBox("Nombre no valido: solo letras, numeros, espacio y . - + * : _", MsgBoxStyle.Exclamation, "ComeCome")
+            Else
+                Nombre_Score(Name)
+                SWName = False
+                REINICIO()
+                MenuS = True
+            End If
+        ElseIf OnGV Or finr Then
+            If Enter And OnGV And PlayerM.Score + Puntos > APuntos(9) Then
+                SWName = True
+            ElseIf Enter Then
+                REINICIO()
+                MenuP = True
+            End If
+        ElseIf Demora >= 0 Then
+            ' Nivel superado: los muros parpadean tres segundos y empieza el siguiente
+            Demora += 1
+            If Demora Mod 15 = 0 Then PPo = Not PPo
+            If Demora = 180 Then
+                Nivel += 1
+                GoNivel = False
+                Initialize()
+                LoadContent()
+            End If
+        ElseIf SWVida Then
+            ' La fila de muerte se ve una vez y luego se pierde la vida
+            Player.Update(gameTime)
+            If Not Player.Activo Then
+                SWVida = False
+                Vidas -= 1
+                If Vidas > 0 Then
+                    Initialize()
+                    LoadContent()
+                Else
+                    OnGV = True
+                    PlaySongs.StopMusic()
+                End If
+            End If
+        Else
+            If Not SWClickJUGAR Then
+                SWClickJUGAR = True
+                If Mus Then PlaySongs.PlayMusic(Music, True)
+            End If
+            If OK Or Nivel = 25 Then
+                JUEGO(gameTime)
+            Else
+                ' READY! hasta Pau segundos o Enter
+                Tiempo += gameTime.ElapsedGameTime.TotalSeconds
+                If Tiempo >= Pau Or Enter Then
+                    OK = True
+                    Tiempo = 0
+                End If
+            End If
+            If Nivel = 25 And Enter And Not PVI And Not FIN Then
+                Ms += 1
+                PVI = True
+            End If
+        End If
+        camara.Update(PlayerM.Posicion, FondoX, FondoY)
+        MyBase.Update(gameTime)
+    End Sub
+    ''' <summary>
+    ''' One frame of play: the player, the big dot and point timers, the fruit, the speed-ups and the
+    ''' chasers with their touches.
+    ''' </summary>
+    Private Sub JUEGO(gameTime As GameTime)
+        Dim SWC As Boolean, Antes As Single = Tiempo
+        Tiempo += gameTime.ElapsedGameTime.TotalSeconds
+        If PVI Then PlayerM.Update(gameTime, TeclaPul, Sonido(0), Son)
+        If Player.Fila <> PlayerM.Movimiento - 1 Then Player.Load(TextP, PlayerM.Posicion, 32, 32, PlayerM.Movimiento - 1, 4, 72, False, 1.0F, True)
+        Player.Posicion = PlayerM.Posicion
+        Player.Update(gameTime)
+        rectPlayer = New Rectangle(PlayerM.Posicion.X, PlayerM.Posicion.Y, Size, Size)
+        If PlayerM.PG Then
+            FANTASMAS_AZUL()
+            If Son Then Sonido(1).Play()
+        End If
+        If LapsusPG >= 0 Then
+            LapsusPG += gameTime.ElapsedGameTime.TotalSeconds
+            If LapsusPG >= 7 Then
+                LapsusPG = -1
+                FANTASMAS_NORMAL(1)
+            End If
+        End If
+        If TempoP >= 0 Then
+            TempoP += gameTime.ElapsedGameTime.TotalMilliseconds
+            If TempoP >= 1000 Then
+                TempoP = -1
+                FANTASMAS_NORMAL(2)
+            End If
+        End If
+        If TempoF >= 0 Then
+            TempoF += gameTime.ElapsedGameTime.TotalMilliseconds
+            If TempoF >= 1000 Then TempoF = -1
+        End If
+        ' La fruta sale una vez por nivel, a los TiFruta segundos, y dura 10
+        If Not ONFruta And Tiempo >= TiFruta Then
+            ONFruta = True
+            SWF = True
+        End If
+        If SWF And Tiempo >= TiFruta + 10 Then SWF = False
+        If SWF And rectPlayer.Intersects(rectFruta) Then
+            SWF = False
+            Puntos += (Nivel * 50) + 50
+            TempoF = 0
+            If Son Then Sonido(4).Play()
+        End If
+        For c As Integer = 1 To 3
+            If Antes < 60 * c And Tiempo >= 60 * c Then VELOCIDADES_TIEMPOExcesivo(c)
+        Next
+        For i As Integer = 0 To Nu
+            ' Sin fantasmas en el nivel 25; un jefe vencido ya no se mueve ni toca
+            If Nivel = 25 Or ((Nivel = 13 Or Nivel = 23) And ((i = 4 And Not SWVerB) Or (i = 5 And Not SWVerB2))) Then Continue For
+            SWC = False
+            GhostM(i).Update2(gameTime, SWC, PlayerM.Posicion)
+            ' Al girar, un fantasma normal mira a su nueva direccion (su fila es Movimiento + d - 1)
+            If SWC And Ghost(i).Fila < 16 Then Ghost(i).Load(TextG, GhostM(i).Posicion, 32, 32, Ghost(i).Fila - Ghost(i).Fila Mod 4 + GhostM(i).Movimiento - 1, 4, 72, False, 1.0F, True)
+            Ghost(i).Posicion = GhostM(i).Posicion
+            Ghost(i).Update(gameTime)
+            rectGhost(i) = New Rectangle(GhostM(i).Posicion.X, GhostM(i).Posicion.Y, Size, Size)
+            If rectGhost(i).Intersects(rectPlayer) Then
+                If Ghost(i).Fila = 16 Then
+                    FANTASMA_COMIDO(i)
+                Else
+                    SWVida = True
+                    Player.Load(TextP, PlayerM.Posicion, 32, 32, 4, 4, 150, False, 1.0F, False)
+                    If Son Then Sonido(3).Play()
+                    Exit For
+                End If
+            End If
+        Next
+    End Sub
+    ''' <summary>
+    ''' A blue chaser eaten: 200, 400, 800... points, and it waits at home with speed 0 until
+    ''' FANTASMAS_NORMAL(2). A boss loses 40 health and is gone at 0.
+    ''' </summary>
+    Private Sub FANTASMA_COMIDO(i As Integer)
+        If ImgPF < 5 Then ImgPF += 1
+        Puntos += 200 * 2 ^ ImgPF
+        PosPF = GhostM(i).Posicion
+        TempoP = 0
+        If Son Then Sonido(2).Play()
+        If i = 4 And (Nivel = 13 Or Nivel = 23) Then
+            Salud -= 40
+            SWVerB = Salud > 0
+            Ghost(i).Activo = SWVerB
+        End If
+        If i = 5 And Nivel = 23 Then
+            Salud2 -= 40
+            SWVerB2 = Salud2 > 0
+            Ghost(i).Activo = SWVerB2
+        End If
+        GhostM(i).Posicion = PosG(i)
+        GhostM(i).PX = PosG(i).X / Size
+        GhostM(i).PY = PosG(i).Y / Size
+        GhostM(i).Movimiento = 4
+        GhostM(i).Velocidad = Vector2.Zero
+        Ghost(i).Posicion = PosG(i)
     End Sub
     Protected Overrides Sub Draw(gameTime As GameTime)
         ' Limpio starts true and is cleared by any tile of value 1 or 2 still on the map. A map
@@ -326,6 +610,7 @@ Public Class Game1
         PlayerM.Score = 0
         Puntos = -1
         Nivel = 1
+        GoNivel = False
         FIN = False
         OK = False
         PlaySongs.StopMusic()

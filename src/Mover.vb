@@ -62,6 +62,21 @@ Public Class Mover
             SWCome = value
         End Set
     End Property
+    'Coloca al actor en su casilla de salida; empieza hacia arriba (los fantasmas salen de su casa)
+    Public Sub Load(Size As Integer, Pos As Vector2, VelX As Single, VelY As Single, AnchoP As Integer, AltoP As Integer, PASO As Integer, Modo As Byte, JU As Byte)
+        Me.Size = Size
+        Me.Pos = Pos
+        Speed = New Vector2(VelX, VelY)
+        Width = AnchoP
+        Height = AltoP
+        PAS = PASO
+        Me.Modo = Modo
+        Me.JU = JU
+        PX = Int(Pos.X / Size)
+        PY = Int(Pos.Y / Size)
+        SW = False
+        Mov = 4
+    End Sub
     ''' <summary>
     ''' Moves a keyboard player. The arrows drive JU 1 and F, S, D, E drive JU 2. Keys are tested in
     ''' the order right, left, down, up, and a key that sets SW blocks the ones tested after it in
