@@ -14,6 +14,8 @@ Module Juego
         Directory.SetCurrentDirectory(If(Carpeta, Directory.CreateTempSubdirectory().FullName))
         Dim g As New Game1()
         g.RunOneFrame()
+        ' Lets the window be mapped and placed before any click.
+        Cuadros(g, 10)
         Return g
     End Function
 
@@ -63,12 +65,11 @@ Module Juego
         Cuadros(g, 3)
     End Sub
 
-    ''' <summary>A key held for N frames, with the pointer over the window.</summary>
+    ''' <summary>A key held for N frames.</summary>
     Sub Tecla(g As Game1, Nombre As String, Optional N As Integer = 3)
-        Xdotool($"mousemove {g.Window.ClientBounds.Center.X} {g.Window.ClientBounds.Center.Y}")
-        Xdotool("keydown " & Nombre)
+        Xdotool("search --name ""^ComeCome   v1.0$"" keydown --window %1 " & Nombre)
         Cuadros(g, N)
-        Xdotool("keyup " & Nombre)
+        Xdotool("search --name ""^ComeCome   v1.0$"" keyup --window %1 " & Nombre)
         Cuadros(g, 3)
     End Sub
 End Module
