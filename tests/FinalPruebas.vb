@@ -83,6 +83,7 @@ Public Class FinalPruebas
             Tecla(g, "Return")
             Assert.True(Campo(g, "MenuP"))
             Assert.Equal(1, Campo(g, "Nivel"))
+            Assert.False(Campo(g, "GoNivel"))
         End Using
     End Sub
 End Class
