@@ -861,9 +861,8 @@ Public Class Game1
     ''' _. Lowercase letters pass because of UCase, and an empty string returns True.
     ''' </summary>
     Private Function ValidoName(ByVal texto As String) As Boolean
-        Dim d, c As Integer, s As String
-        d = Len(texto)
-        For c = 1 To d
+        Dim c As Integer, s As String
+        For c = 1 To Len(texto)
             s = Mid(UCase(texto), c, 1)
             If InStr(1, s, "A") = 0 And InStr(1, s, "B") = 0 And InStr(1, s, "C") = 0 And InStr(1, s, "D") = 0 And InStr(1, s, "E") = 0 And InStr(1, s, "F") = 0 And InStr(1, s, "G") = 0 And InStr(1, s, "H") = 0 And InStr(1, s, "I") = 0 And InStr(1, s, "J") = 0 And InStr(1, s, "K") = 0 And InStr(1, s, "L") = 0 And InStr(1, s, "M") = 0 And InStr(1, s, "N") = 0 And InStr(1, s, "O") = 0 And InStr(1, s, "P") = 0 And InStr(1, s, "Q") = 0 And InStr(1, s, "R") = 0 And InStr(1, s, "S") = 0 And InStr(1, s, "T") = 0 And InStr(1, s, "U") = 0 And InStr(1, s, "V") = 0 And InStr(1, s, "W") = 0 And InStr(1, s, "X") = 0 And InStr(1, s, "Y") = 0 And InStr(1, s, "Z") = 0 And InStr(1, s, "0") = 0 And InStr(1, s, "1") = 0 And InStr(1, s, "2") = 0 And InStr(1, s, "3") = 0 And InStr(1, s, "4") = 0 And InStr(1, s, "5") = 0 And InStr(1, s, "6") = 0 And InStr(1, s, "7") = 0 And InStr(1, s, "8") = 0 And InStr(1, s, "9") = 0 And InStr(1, s, " ") = 0 And InStr(1, s, ".") = 0 And InStr(1, s, "-") = 0 And InStr(1, s, "+") = 0 And InStr(1, s, "*") = 0 And InStr(1, s, ":") = 0 And InStr(1, s, "_") = 0 Then
                 Return False
@@ -894,19 +893,15 @@ Public Class Game1
     ''' restores the default table and rewrites the file with it.
     ''' </summary>
     Private Sub Leer_Binario()
-        Dim _Archivo As Stream, Linea As Integer, bNivel As Byte, BModo As Byte, Texto As String
+        Dim _Archivo As Stream
         Try
             _Archivo = File.Open("ComeCome.dat", FileMode.Open, FileAccess.Read)
             Using reader As BinaryReader = New BinaryReader(_Archivo)
                 For i As Short = 0 To 9
-                    Linea = reader.ReadInt32()
-                    APuntos(i) = Linea
-                    Texto = reader.ReadString()
-                    AName(i) = Texto
-                    bNivel = reader.ReadByte()
-                    ANivel(i) = bNivel
-                    BModo = reader.ReadByte()
-                    AModo(i) = BModo
+                    APuntos(i) = reader.ReadInt32()
+                    AName(i) = reader.ReadString()
+                    ANivel(i) = reader.ReadByte()
+                    AModo(i) = reader.ReadByte()
                 Next
                 reader.Close()
                 _Archivo.Close()
