@@ -923,8 +923,7 @@ Public Class Game1
         APuntos(9) = PlayerM.Score + Puntos
         ' Names are stored in uppercase and cut to 12 characters.
         AName(9) = UCase(Left(ElNombre, 12))
-        ' CByte throws above 255; levels 1 to 25 fit.
-        ANivel(9) = CByte(Nivel)
+        ANivel(9) = Nivel
         AModo(9) = Dif
         ' Bubble sort, descending by score. Nine passes of nine comparisons are enough for ten
         ' entries. The strict < leaves equal scores in their current order, so a new tie ends up
