@@ -447,7 +447,7 @@ Public Class Game1
         ' SpriteSortMode.Immediate renders in call order. A player outside the inner field is
         ' drawn before the tiles, so the tiles cover it. Inside the field it is drawn after the
         ' ghosts.
-        If PlayerM.Posicion.X < 32 Or PlayerM.Posicion.X > PASO Or PlayerM.Posicion.Y < 32 Or PlayerM.Posicion.Y > 544 Then
+        If PlayerM.Posicion.X < Size Or PlayerM.Posicion.X > PASO Or PlayerM.Posicion.Y < Size Or PlayerM.Posicion.Y > 544 Then
             Player.Draw(spriteBatch, Color.White)
             PASEOP = True
         End If

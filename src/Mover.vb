@@ -119,7 +119,7 @@ Public Class Mover
                 End If
                 ' Positions under 32 are let through so the wrap below can move the player to the
                 ' right edge.
-                If Mapa(PY, PX) <= 2 Or Pos.X < 32 Then ' se pone 32 por que el muro es de 32 pixeles es la inicial 
+                If Mapa(PY, PX) <= 2 Or Pos.X < Size Then ' se pone Size por que el muro es de un bloque es la inicial 
                     SW = True
                 Else
                     Pos.X += Speed.X
@@ -157,7 +157,7 @@ Public Class Mover
                 If PY = -1 Then
                     PY = 0
                 End If
-                If Mapa(PY, PX) <= 2 Or Pos.Y < 32 Then
+                If Mapa(PY, PX) <= 2 Or Pos.Y < Size Then
                     SW = True
                 Else
                     Pos.Y += Speed.Y
@@ -176,12 +176,12 @@ Public Class Mover
                 Pos.X = PX * Size
                 ' Horizontal wrap: leaving past x 32 reappears at PAS, on column PAS \ 32, and
                 ' leaving past PAS reappears on column 1.
-                If Pos.X < 32 Then
+                If Pos.X < Size Then
                     Pos.X = PAS
-                    PX = PAS \ 32
+                    PX = PAS \ Size
                 End If
                 If Pos.X > PAS Then
-                    Pos.X = 32
+                    Pos.X = Size
                     PX = 1
                 End If
                 'SONIDO
@@ -207,13 +207,13 @@ Public Class Mover
             ElseIf Mov = 3 Or Mov = 4 Then
                 Pos.Y = PY * Size
                 ' Vertical wrap between row 1 (y 32) and row 17 (y 544).
-                If Pos.Y < 32 Then
+                If Pos.Y < Size Then
                     Pos.Y = 544
                     PY = 17
                 End If
                 If Pos.Y > 544 Then
 
-                    Pos.Y = 32
+                    Pos.Y = Size
                     PY = 1
                 End If
                 'SONIDO
