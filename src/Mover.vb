@@ -6,7 +6,7 @@ Imports Microsoft.Xna.Framework.Audio                           'P Sonido
 ''' left, 3 down, 4 up.
 ''' </summary>
 Public Class Mover
-    Private Size As Integer 'TAMAÑO FUENTE LETRA
+    Private Size As Integer 'TAMAÑO DEL BLOQUE
     Private Pos, Speed As Vector2                               'Coordenadas/velocidad del jugador y movimiento IA
     Public PX, PY As Single                                     'Posicion Bloques
     ''' <summary>
@@ -82,7 +82,7 @@ Public Class Mover
     ''' the order right, left, down, up, and a key that sets SW blocks the ones tested after it in
     ''' the same frame.
     ''' </summary>
-    Public Sub Update(gameTime As GameTime, TeclaPulsada As Input.KeyboardState, Waka As SoundEffect, S As Boolean)
+    Public Sub Update(gameTime As GameTime, TeclaPulsada As Input.KeyboardState, Waka As SoundEffect, Son As Boolean)
         'SW, detecta si el jugador se choca con un muro
         If (TeclaPulsada.IsKeyDown(Input.Keys.Right) And SW = False And JU = 1) Or (TeclaPulsada.IsKeyDown(Input.Keys.F) And SW = False And JU = 2) Then
             Pos.X += Speed.X
@@ -186,7 +186,7 @@ Public Class Mover
                 End If
                 'SONIDO
                 If Mapa(PY, PX) > 0 Then
-                    If S = True Then 'para reproducir el sonido dependiendo de la programacion en el menu
+                    If Son = True Then 'para reproducir el sonido dependiendo de la programacion en el menu
                         Waka.Play()
                     End If
                     If Mapa(PY, PX) = 1 Then
@@ -218,7 +218,7 @@ Public Class Mover
                 End If
                 'SONIDO
                 If Mapa(PY, PX) > 0 Then
-                    If S = True Then
+                    If Son = True Then
                         Waka.Play()
                     End If
                     If Mapa(PY, PX) = 1 Then
