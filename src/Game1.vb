@@ -919,7 +919,7 @@ Public Class Game1
     ''' The new entry overwrites the tenth, lowest slot before sorting.
     ''' </summary>
     Private Sub Nombre_Score(ByVal ElNombre As String)
-        Dim temp2, temp3 As Short, tempIN As Integer, tempNO As String, bNIVEL, BMODO As Byte
+        Dim Pasada, Fila As Short, tempIN As Integer, tempNO As String, bNIVEL, BMODO As Byte
         APuntos(9) = PlayerM.Score + Puntos
         ' Names are stored in uppercase and cut to 12 characters.
         AName(9) = UCase(Left(ElNombre, 12))
@@ -928,21 +928,21 @@ Public Class Game1
         ' Bubble sort, descending by score. Nine passes of nine comparisons are enough for ten
         ' entries. The strict < leaves equal scores in their current order, so a new tie ends up
         ' below the older entry. All four arrays are swapped together so each row stays intact.
-        For temp2 = 0 To 8
-            For temp3 = 0 To 8
-                If APuntos(temp3) < APuntos(temp3 + 1) Then
-                    tempIN = APuntos(temp3)
-                    APuntos(temp3) = APuntos(temp3 + 1)
-                    APuntos(temp3 + 1) = tempIN
-                    tempNO = AName(temp3)
-                    AName(temp3) = AName(temp3 + 1)
-                    AName(temp3 + 1) = tempNO
-                    bNIVEL = ANivel(temp3)
-                    ANivel(temp3) = ANivel(temp3 + 1)
-                    ANivel(temp3 + 1) = bNIVEL
-                    BMODO = AModo(temp3)
-                    AModo(temp3) = AModo(temp3 + 1)
-                    AModo(temp3 + 1) = BMODO
+        For Pasada = 0 To 8
+            For Fila = 0 To 8
+                If APuntos(Fila) < APuntos(Fila + 1) Then
+                    tempIN = APuntos(Fila)
+                    APuntos(Fila) = APuntos(Fila + 1)
+                    APuntos(Fila + 1) = tempIN
+                    tempNO = AName(Fila)
+                    AName(Fila) = AName(Fila + 1)
+                    AName(Fila + 1) = tempNO
+                    bNIVEL = ANivel(Fila)
+                    ANivel(Fila) = ANivel(Fila + 1)
+                    ANivel(Fila + 1) = bNIVEL
+                    BMODO = AModo(Fila)
+                    AModo(Fila) = AModo(Fila + 1)
+                    AModo(Fila + 1) = BMODO
                 End If
             Next
         Next
